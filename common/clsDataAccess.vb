@@ -18,63 +18,41 @@ Public Class clsDataAccess
 
     ''' <summary>パネルメーカーテーブル書き込み</summary>
     Public Function SaveCnvMakerTbl(ByVal sPath As String, ByVal sArrMaker As ArrayList) As Boolean
-        Dim sRows As New List(Of String())
-        For Each uMaker As clsDefine.PANEL_MAKER In sArrMaker
-            sRows.Add({uMaker.sPanelMaker, uMaker.sPanelMakerName})
-        Next
-        Return SaveTbl(sPath, MAKER_TBL, sRows)
+        Return SaveTbl(Of clsDefine.PANEL_MAKER)(sPath, MAKER_TBL, sArrMaker, _
+            Function(u) {u.sPanelMaker, u.sPanelMakerName})
     End Function
 
     ''' <summary>パネル情報テーブル書き込み</summary>
     Public Function SaveCnvPanelTbl(ByVal sPath As String, ByVal sArrPanel As ArrayList) As Boolean
-        Dim sRows As New List(Of String())
-        For Each uPanel As clsDefine.PANEL In sArrPanel
-            sRows.Add({uPanel.sPanelKata, uPanel.sPanelMaker, _
-                       uPanel.fTanraku.ToString("R", CultureInfo.InvariantCulture), _
-                       uPanel.fKaihou.ToString("R", CultureInfo.InvariantCulture), _
-                       uPanel.fTyokuretu.ToString("R", CultureInfo.InvariantCulture), _
-                       uPanel.fKyokusen.ToString("R", CultureInfo.InvariantCulture)})
-        Next
-        Return SaveTbl(sPath, PANEL_TBL, sRows)
+        Return SaveTbl(Of clsDefine.PANEL)(sPath, PANEL_TBL, sArrPanel, _
+            Function(u) {u.sPanelKata, u.sPanelMaker, _
+                         u.fTanraku.ToString("R", CultureInfo.InvariantCulture), _
+                         u.fKaihou.ToString("R", CultureInfo.InvariantCulture), _
+                         u.fTyokuretu.ToString("R", CultureInfo.InvariantCulture), _
+                         u.fKyokusen.ToString("R", CultureInfo.InvariantCulture)})
     End Function
 
     ''' <summary>顧客情報テーブル書き込み</summary>
     Public Function SaveCnvKokyakuTbl(ByVal sPath As String, ByVal sArrKokyaku As ArrayList) As Boolean
-        Dim sRows As New List(Of String())
-        For Each uKokyaku As clsDefine.KOKYAKU In sArrKokyaku
-            With uKokyaku
-                sRows.Add({.sKokyakuNo, .sKokyakuName, .sKanaName, .sSetti, .sSettibi, .sYuubin, .sJyuusyo, _
-                           .sTel1, .sTel2, .sMail, .sPanelMaker, .sPanelKata, .sPawakonMaker, .sTourokubi})
-            End With
-        Next
-        Return SaveTbl(sPath, KOKYAKU_TBL, sRows)
+        Return SaveTbl(Of clsDefine.KOKYAKU)(sPath, KOKYAKU_TBL, sArrKokyaku, _
+            Function(u) {u.sKokyakuNo, u.sKokyakuName, u.sKanaName, u.sSetti, u.sSettibi, u.sYuubin, u.sJyuusyo, _
+                         u.sTel1, u.sTel2, u.sMail, u.sPanelMaker, u.sPanelKata, u.sPawakonMaker, u.sTourokubi})
     End Function
 
     ''' <summary>計測管理テーブル書き込み</summary>
     Public Function SaveCnvSokuteiTbl(ByVal sPath As String, ByVal sArrSokutei As ArrayList) As Boolean
-        Dim sRows As New List(Of String())
-        For Each uSokutei As clsDefine.KEISOKU_DATA In sArrSokutei
-            sRows.Add({uSokutei.sCode, uSokutei.sKeisokubi, uSokutei.sFileName, uSokutei.sSyubetu})
-        Next
-        Return SaveTbl(sPath, SOKUTEI_TBL, sRows)
+        Return SaveTbl(Of clsDefine.KEISOKU_DATA)(sPath, SOKUTEI_TBL, sArrSokutei, _
+            Function(u) {u.sCode, u.sKeisokubi, u.sFileName, u.sSyubetu})
     End Function
 
-    ''' <summary>フォルダー sPath(末尾 \)にファイル sFile を作り、sRows を1行1レコードで書く。</summary>
-    Private Function SaveTbl(ByVal sPath As String, ByVal sFile As String, ByVal sRows As List(Of String())) As Boolean
-        Dim sLine As New StringBuilder
-
+    ''' <summary>フォルダー sPath(末尾 \)にファイル sFile を作り、sArrTbl を1行1レコードで書く。</summary>
+    Private Function SaveTbl(Of T)(ByVal sPath As String, ByVal sFile As String, ByVal sArrTbl As ArrayList, _
+                                   ByVal toFields As Func(Of T, String())) As Boolean
         Try
             Directory.CreateDirectory(sPath)
             Using sw As New StreamWriter(sPath & sFile, False, Encoding.UTF8)
-                For Each sFields As String() In sRows
-                    sLine.Clear()
-                    For iCnt As Integer = 0 To sFields.Length - 1
-                        If iCnt > 0 Then
-                            sLine.Append(",")
-                        End If
-                        sLine.Append("""" & Replace(sFields(iCnt) & "", """", """""") & """")
-                    Next
-                    sw.WriteLine(sLine.ToString())
+                For Each uRecord As T In sArrTbl
+                    sw.WriteLine(String.Join(",", toFields(uRecord).Select(Function(s) """" & Replace(s & "", """", """""") & """")))
                 Next
             End Using
             Return True
@@ -89,94 +67,40 @@ Public Class clsDataAccess
 
     ''' <summary>パネルメーカーテーブル読み込み</summary>
     Public Function SetMakerTbl(ByVal sPath As String, ByVal sArrMaker As ArrayList) As Boolean
-        Dim sRows As List(Of String()) = ReadTbl(sPath, MAKER_TBL)
-        Dim uMaker As clsDefine.PANEL_MAKER
-
-        If sRows Is Nothing Then
-            Return False
-        End If
-        sArrMaker.Clear()
-        For Each sFields As String() In sRows
-            uMaker.sPanelMaker = sFields(0)
-            uMaker.sPanelMakerName = sFields(1)
-            sArrMaker.Add(uMaker)
-        Next
-        Return True
+        Return SetTbl(sPath, MAKER_TBL, sArrMaker, _
+            Function(f) New clsDefine.PANEL_MAKER With {.sPanelMaker = f(0), .sPanelMakerName = f(1)})
     End Function
 
     ''' <summary>パネル情報テーブル読み込み</summary>
     Public Function SetPanelTbl(ByVal sPath As String, ByVal sArrPanel As ArrayList) As Boolean
-        Dim sRows As List(Of String()) = ReadTbl(sPath, PANEL_TBL)
-        Dim uPanel As clsDefine.PANEL
-
-        If sRows Is Nothing Then
-            Return False
-        End If
-        sArrPanel.Clear()
-        For Each sFields As String() In sRows
-            uPanel.sPanelKata = sFields(0)
-            uPanel.sPanelMaker = sFields(1)
-            uPanel.fTanraku = Single.Parse(sFields(2), CultureInfo.InvariantCulture)
-            uPanel.fKaihou = Single.Parse(sFields(3), CultureInfo.InvariantCulture)
-            uPanel.fTyokuretu = Single.Parse(sFields(4), CultureInfo.InvariantCulture)
-            uPanel.fKyokusen = Single.Parse(sFields(5), CultureInfo.InvariantCulture)
-            sArrPanel.Add(uPanel)
-        Next
-        Return True
+        Return SetTbl(sPath, PANEL_TBL, sArrPanel, _
+            Function(f) New clsDefine.PANEL With {.sPanelKata = f(0), .sPanelMaker = f(1), _
+                .fTanraku = Single.Parse(f(2), CultureInfo.InvariantCulture), _
+                .fKaihou = Single.Parse(f(3), CultureInfo.InvariantCulture), _
+                .fTyokuretu = Single.Parse(f(4), CultureInfo.InvariantCulture), _
+                .fKyokusen = Single.Parse(f(5), CultureInfo.InvariantCulture)})
     End Function
 
     ''' <summary>顧客情報テーブル読み込み</summary>
     Public Function SetKokyakuTbl(ByVal sPath As String, ByVal sArrKokyaku As ArrayList) As Boolean
-        Dim sRows As List(Of String()) = ReadTbl(sPath, KOKYAKU_TBL)
-        Dim uKokyaku As clsDefine.KOKYAKU
-
-        If sRows Is Nothing Then
-            Return False
-        End If
-        sArrKokyaku.Clear()
-        For Each sFields As String() In sRows
-            With uKokyaku
-                .sKokyakuNo = sFields(0)
-                .sKokyakuName = sFields(1)
-                .sKanaName = sFields(2)
-                .sSetti = sFields(3)
-                .sSettibi = sFields(4)
-                .sYuubin = sFields(5)
-                .sJyuusyo = sFields(6)
-                .sTel1 = sFields(7)
-                .sTel2 = sFields(8)
-                .sMail = sFields(9)
-                .sPanelMaker = sFields(10)
-                .sPanelKata = sFields(11)
-                .sPawakonMaker = sFields(12)
-                .sTourokubi = sFields(13)
-            End With
-            sArrKokyaku.Add(uKokyaku)
-        Next
-        Return True
+        Return SetTbl(sPath, KOKYAKU_TBL, sArrKokyaku, _
+            Function(f) New clsDefine.KOKYAKU With {.sKokyakuNo = f(0), .sKokyakuName = f(1), .sKanaName = f(2), _
+                .sSetti = f(3), .sSettibi = f(4), .sYuubin = f(5), .sJyuusyo = f(6), .sTel1 = f(7), .sTel2 = f(8), _
+                .sMail = f(9), .sPanelMaker = f(10), .sPanelKata = f(11), .sPawakonMaker = f(12), .sTourokubi = f(13)})
     End Function
 
     ''' <summary>計測管理テーブル読み込み</summary>
     Public Function SetSokuteiTbl(ByVal sPath As String, ByVal sArrSokutei As ArrayList) As Boolean
-        Dim sRows As List(Of String()) = ReadTbl(sPath, SOKUTEI_TBL)
-        Dim uSokutei As clsDefine.KEISOKU_DATA
-
-        If sRows Is Nothing Then
-            Return False
-        End If
-        sArrSokutei.Clear()
-        For Each sFields As String() In sRows
-            uSokutei.sCode = sFields(0)
-            uSokutei.sKeisokubi = sFields(1)
-            uSokutei.sFileName = sFields(2)
-            uSokutei.sSyubetu = sFields(3)
-            sArrSokutei.Add(uSokutei)
-        Next
-        Return True
+        Return SetTbl(sPath, SOKUTEI_TBL, sArrSokutei, _
+            Function(f) New clsDefine.KEISOKU_DATA With {.sCode = f(0), .sKeisokubi = f(1), .sFileName = f(2), .sSyubetu = f(3)})
     End Function
 
-    ''' <summary>フォルダー sPath のファイル sFile の全レコードを読む。読めなければ Nothing。</summary>
-    Private Function ReadTbl(ByVal sPath As String, ByVal sFile As String) As List(Of String())
+    ''' <summary>
+    ''' フォルダー sPath のファイル sFile を読み、sArrTbl を空にしてから1行1レコードで入れる。
+    ''' ファイルが読めなければ False(sArrTbl はそのまま)。
+    ''' </summary>
+    Private Function SetTbl(ByVal sPath As String, ByVal sFile As String, ByVal sArrTbl As ArrayList, _
+                            ByVal toRecord As Func(Of String(), Object)) As Boolean
         Dim sRows As New List(Of String())
 
         Try
@@ -188,10 +112,15 @@ Public Class clsDataAccess
                     sRows.Add(parser.ReadFields())
                 End While
             End Using
-            Return sRows
         Catch ex As Exception
-            Return Nothing
+            Return False
         End Try
+
+        sArrTbl.Clear()
+        For Each sFields As String() In sRows
+            sArrTbl.Add(toRecord(sFields))
+        Next
+        Return True
     End Function
 
 #End Region
@@ -200,24 +129,25 @@ Public Class clsDataAccess
 
     ''' <summary>パネルメーカーコードの最大値。空のリストは "0000"。</summary>
     Public Function GetMakerMaxCode(ByRef sCode As String, ByVal sArrMaker As ArrayList) As Boolean
-        sCode = "0000"
-        For Each uMaker As clsDefine.PANEL_MAKER In sArrMaker
-            If String.CompareOrdinal(uMaker.sPanelMaker, sCode) > 0 Then
-                sCode = uMaker.sPanelMaker
-            End If
-        Next
+        sCode = MaxCode(sArrMaker.Cast(Of clsDefine.PANEL_MAKER).Select(Function(u) u.sPanelMaker))
         Return True
     End Function
 
     ''' <summary>顧客番号の最大値。空のリストは "0000"。</summary>
     Public Function GetKokyakuMaxCode(ByRef sCode As String, ByVal sArrKokyaku As ArrayList) As Boolean
-        sCode = "0000"
-        For Each uKokyaku As clsDefine.KOKYAKU In sArrKokyaku
-            If String.CompareOrdinal(uKokyaku.sKokyakuNo, sCode) > 0 Then
-                sCode = uKokyaku.sKokyakuNo
+        sCode = MaxCode(sArrKokyaku.Cast(Of clsDefine.KOKYAKU).Select(Function(u) u.sKokyakuNo))
+        Return True
+    End Function
+
+    ''' <summary>コードの最大値(DB の MAX と同じく文字列として比較)。</summary>
+    Private Function MaxCode(ByVal sCodes As IEnumerable(Of String)) As String
+        Dim sMax As String = "0000"
+        For Each sCode As String In sCodes
+            If String.CompareOrdinal(sCode, sMax) > 0 Then
+                sMax = sCode
             End If
         Next
-        Return True
+        Return sMax
     End Function
 
 #End Region
