@@ -41,18 +41,7 @@ Public Class AddToListTests
 
     ''' <summary>Runs the merge as a user does: both folders, リスト追加, Yes.</summary>
     Private Function Merge() As Tuple(Of Boolean, Color, String)
-        Dim result As Tuple(Of Boolean, Color, String) = Nothing
-        Ui.Run(Sub()
-                   Using form As New frmAddToList
-                       form.Show()
-                       Find(Of TextBox)(form, "txtDataOutputPathFromVer1").Text = sVer1
-                       Find(Of TextBox)(form, "txtInstollPathForVer2").Text = sVer2
-                       Ui.ClickAndAnswer(Find(Of Button)(form, "btnAddToVer2"), "Yes", Sub(box) Assert.Equal("No", box.ActiveControl.Text))
-                       Ui.WaitForWorker(form)
-                       result = Ui.Message(form)
-                   End Using
-               End Sub)
-        Return result
+        Return Ui.RunJob(Function() New frmAddToList, "btnAddToVer2", "txtDataOutputPathFromVer1", sVer1, "txtInstollPathForVer2", sVer2)
     End Function
 
     Private Function DataFiles() As String()

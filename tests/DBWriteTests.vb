@@ -25,17 +25,7 @@ Public Class DBWriteTests
 
     ''' <summary>Runs the export as a user does: output folder, DBデータ書き出し, Yes.</summary>
     Private Function Export() As Tuple(Of Boolean, Color, String)
-        Dim result As Tuple(Of Boolean, Color, String) = Nothing
-        Ui.Run(Sub()
-                   Using form As New frmDBWrite
-                       form.Show()
-                       Find(Of TextBox)(form, "txtDbOutputPath").Text = sOut
-                       Ui.ClickAndAnswer(Find(Of Button)(form, "btnWriteDB"), "Yes", Sub(box) Assert.Equal("No", box.ActiveControl.Text))
-                       Ui.WaitForWorker(form)
-                       result = Ui.Message(form)
-                   End Using
-               End Sub)
-        Return result
+        Return Ui.RunJob(Function() New frmDBWrite, "btnWriteDB", "txtDbOutputPath", sOut)
     End Function
 
     <Fact>

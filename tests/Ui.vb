@@ -69,6 +69,27 @@ Friend Module Ui
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' Runs a tool's job as a user does: types the folders (pairs of text box and value), clicks
+    ''' sButton, answers Yes (No being the default) and waits for the worker. Returns the message.
+    ''' </summary>
+    Public Function RunJob(ByVal newForm As Func(Of Form), ByVal sButton As String, ByVal ParamArray sFolders() As String) As Tuple(Of Boolean, Color, String)
+        Dim result As Tuple(Of Boolean, Color, String) = Nothing
+        Run(Sub()
+                Using form As Form = newForm()
+                    form.Show()
+                    For i As Integer = 0 To sFolders.Length - 1 Step 2
+                        Find(Of TextBox)(form, sFolders(i)).Text = sFolders(i + 1)
+                    Next
+                    ClickAndAnswer(Find(Of Button)(form, sButton), "Yes", Sub(box) Assert.Equal("No", box.ActiveControl.Text))
+                    WaitForWorker(form)
+                    Dim label As Label = Find(Of Label)(form, "lblMsg")
+                    result = Tuple.Create(label.Visible, label.ForeColor, label.Text)
+                End Using
+            End Sub)
+        Return result
+    End Function
+
     ''' <summary>Pumps messages until the worker has handed control back (終了 enabled again).</summary>
     Public Sub WaitForWorker(ByVal form As Form)
         Dim watch As Stopwatch = Stopwatch.StartNew()
@@ -79,12 +100,6 @@ Friend Module Ui
         Loop Until Find(Of Button)(form, "btnEnd").Enabled
         Application.DoEvents()
     End Sub
-
-    ''' <summary>The message label after the run: shown, its colour and its text.</summary>
-    Public Function Message(ByVal form As Form) As Tuple(Of Boolean, Color, String)
-        Dim label As Label = Find(Of Label)(form, "lblMsg")
-        Return Tuple.Create(label.Visible, label.ForeColor, label.Text)
-    End Function
 
     Public Function Find(Of T As Control)(ByVal form As Form, ByVal sName As String) As T
         Return CType(form.Controls.Find(sName, True)(0), T)
