@@ -127,7 +127,7 @@ Module SqlExpress
         Dim iOffset As Integer = BitConverter.ToUInt16(login, 78)
         Dim iLength As Integer = BitConverter.ToUInt16(login, 80)
         Dim sspi As String = Encoding.GetEncoding(28591).GetString(login, iOffset, iLength)
-        Dim iNtlm As Integer = sspi.IndexOf("NTLMSSP" & ChrW(0))
+        Dim iNtlm As Integer = sspi.IndexOf("NTLMSSP" & ChrW(0), StringComparison.Ordinal)
         Dim uFlags As UInteger = BitConverter.ToUInt32(login, iOffset + iNtlm + 12)
         uFlags = (uFlags And &HE2888235UI) Or &H810201UI
 
