@@ -23,7 +23,7 @@ Public Class StandIn
     Public Sub Reset()
         Exec("DROP TABLE IF EXISTS M_パネルメーカー; DROP TABLE IF EXISTS M_パネル情報; " &
              "DROP TABLE IF EXISTS M_顧客情報; DROP TABLE IF EXISTS T_計測管理;")
-        Exec(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TRACE_PC.sql")))
+        Exec(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema.sql")))
     End Sub
 
     ''' <summary>Runs sSQL with values as the parameters @p0, @p1, ...</summary>

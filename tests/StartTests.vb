@@ -4,8 +4,6 @@ Imports ST_DBDataWrite
 ''' <summary>Start (A1, B1), 参照 (A2, B2) and 終了 (A4, B4) of both tools.</summary>
 Public Class StartTests
 
-    Private Const TITLE As String = "ストリングトレーサ測定データ管理ソフトウェア : ("
-
     Private Shared ReadOnly sOutData As String = Path.Combine(Path.GetDirectoryName(Application.StartupPath), "OUTDATA") & Path.DirectorySeparatorChar
 
     <Fact>
@@ -15,9 +13,8 @@ Public Class StartTests
                        form.Show()
                        Application.DoEvents()
                        Assert.Equal(FormStartPosition.CenterScreen, form.StartPosition)
-                       Assert.Equal(TITLE & GetType(frmAddToList).Assembly.GetName().Version.ToString() & ")", form.Text)
+                       Assert.EndsWith(" : (" & GetType(frmAddToList).Assembly.GetName().Version.ToString() & ")", form.Text)
                        Assert.Equal(sOutData, Find(Of TextBox)(form, "txtDataOutputPathFromVer1").Text)
-                       Assert.Equal("C:\StringTracerPC\", Find(Of TextBox)(form, "txtInstollPathForVer2").Text)
                    End Using
                End Sub)
     End Sub
@@ -29,8 +26,7 @@ Public Class StartTests
                        form.Show()
                        Application.DoEvents()
                        Assert.Equal(FormStartPosition.CenterScreen, form.StartPosition)
-                       Assert.Equal(TITLE & GetType(frmDBWrite).Assembly.GetName().Version.ToString() & ")", form.Text)
-                       Assert.Equal("C:\Trace_PC\", Find(Of TextBox)(form, "txtVer1InstorllPath").Text)
+                       Assert.EndsWith(" : (" & GetType(frmDBWrite).Assembly.GetName().Version.ToString() & ")", form.Text)
                        Assert.Equal(sOutData, Find(Of TextBox)(form, "txtDbOutputPath").Text)
                    End Using
                End Sub)

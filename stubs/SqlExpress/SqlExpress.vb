@@ -4,7 +4,7 @@
 '   - TDS on that port: PRELOGIN without encryption, LOGIN7 with the Windows login (NTLM inside
 '     SPNEGO, any credentials taken), then SQL batches run for real on SQLite (Mono.Data.Sqlite);
 '   - rows as NVARCHAR, INTN(8), FLTN(8) and VARBINARY(MAX); SQLite errors as TDS errors.
-' Usage: mono SqlExpress.exe <database file>. A missing file is made from 002's TRACE_PC.sql.
+' Usage: mono SqlExpress.exe <database file>. A missing file is made from 002's schema.sql.
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
@@ -20,7 +20,7 @@ Module SqlExpress
     Sub Main(ByVal args() As String)
         sDbFile = Path.GetFullPath(args(0))
         If Not File.Exists(sDbFile) Then
-            Using sr As New StreamReader(Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("TRACE_PC.sql"))
+            Using sr As New StreamReader(Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("schema.sql"))
                 RunSqlite(sr.ReadToEnd(), Nothing)
             End Using
         End If

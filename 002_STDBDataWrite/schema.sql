@@ -1,4 +1,4 @@
--- TRACE_PC データベースのスキーマ(clsSqlmdl が読み書きする4テーブル)。
+-- データベースのスキーマ(clsSqlmdl が読み書きする4テーブル)。
 -- SQL Server と SQLite(stubs の SQL Server Express スタンドイン)の両方で実行できる形で書く。
 
 -- パネルメーカー
