@@ -6,28 +6,17 @@ Public Class StartTests
 
     Private Shared ReadOnly sOutData As String = Path.Combine(Path.GetDirectoryName(Application.StartupPath), "OUTDATA") & Path.DirectorySeparatorChar
 
-    <Fact>
-    Public Sub AddToList_opens_centred_with_version_and_default_folders()
+    <Theory>
+    <InlineData(GetType(frmAddToList), "txtDataOutputPathFromVer1")>
+    <InlineData(GetType(frmDBWrite), "txtDbOutputPath")>
+    Public Sub Opens_centred_with_version_and_output_folder(ByVal formType As Type, ByVal sOutput As String)
         Ui.Run(Sub()
-                   Using form As New frmAddToList
+                   Using form As Form = CType(Activator.CreateInstance(formType), Form)
                        form.Show()
                        Application.DoEvents()
                        Assert.Equal(FormStartPosition.CenterScreen, form.StartPosition)
-                       Assert.EndsWith(" : (" & GetType(frmAddToList).Assembly.GetName().Version.ToString() & ")", form.Text)
-                       Assert.Equal(sOutData, Find(Of TextBox)(form, "txtDataOutputPathFromVer1").Text)
-                   End Using
-               End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub DBWrite_opens_centred_with_version_and_default_folders()
-        Ui.Run(Sub()
-                   Using form As New frmDBWrite
-                       form.Show()
-                       Application.DoEvents()
-                       Assert.Equal(FormStartPosition.CenterScreen, form.StartPosition)
-                       Assert.EndsWith(" : (" & GetType(frmDBWrite).Assembly.GetName().Version.ToString() & ")", form.Text)
-                       Assert.Equal(sOutData, Find(Of TextBox)(form, "txtDbOutputPath").Text)
+                       Assert.EndsWith(" : (" & formType.Assembly.GetName().Version.ToString() & ")", form.Text)
+                       Assert.Equal(sOutData, Find(Of TextBox)(form, sOutput).Text)
                    End Using
                End Sub)
     End Sub
