@@ -44,18 +44,14 @@ Public Class clsFileIO
     End Function
 
     ''' <summary>
-    ''' フォルダー sSrcDir を中身ごと sDestDir の下へ同じ名前でコピーする。既にあるファイルは上書きする。
+    ''' フォルダー sSrcDir の中身をフォルダー sDestDir(なければ作る)へコピーする。既にあるファイルは上書きする。
     ''' </summary>
     Public Function pfCopyDir(ByVal sSrcDir As String, ByVal sDestDir As String) As Boolean
-        Dim sName As String
-
         Try
             If Directory.Exists(sSrcDir) = False Then
                 Return False
             End If
-            sName = sSrcDir.TrimEnd("\"c, "/"c)
-            sName = sName.Substring(sName.LastIndexOfAny({"\"c, "/"c}) + 1)
-            FileIO.FileSystem.CopyDirectory(sSrcDir, Path.Combine(sDestDir, sName), True)
+            FileIO.FileSystem.CopyDirectory(sSrcDir, sDestDir, True)
             Return True
         Catch ex As Exception
             Return False

@@ -64,10 +64,24 @@ Public Class AddToListTests
                      kokyaku.Cast(Of KOKYAKU).Select(Function(k) k.sKokyakuNo & " " & k.sPanelMaker))
         Assert.Equal({"0001 OLD.csv", "0008 M01.csv", "0009 M02.csv"},
                      sokutei.Cast(Of KEISOKU_DATA).Select(Function(k) k.sCode & " " & k.sFileName))
-        ' The folders are copied under their Ver1 codes.
-        Assert.True(File.Exists(sVer2 & "CSV/0001/20230101/OLD.csv"))
-        Assert.Equal(sVer1 & "CONV/0001/20240101/M01.csv", File.ReadAllText(sVer2 & "CSV/0001/20240101/M01.csv"))
-        Assert.Equal(sVer1 & "CONV/0002/20240201/M02.csv", File.ReadAllText(sVer2 & "CSV/0002/20240201/M02.csv"))
+        ' The folders are copied under the new codes; Ver2's own 0001 keeps only its own files.
+        Assert.Equal({"20230101"}, Directory.GetDirectories(sVer2 & "CSV/0001").Select(Function(s) Path.GetFileName(s)))
+        Assert.Equal(sVer1 & "CONV/0001/20240101/M01.csv", File.ReadAllText(sVer2 & "CSV/0008/20240101/M01.csv"))
+        Assert.Equal(sVer1 & "CONV/0002/20240201/M02.csv", File.ReadAllText(sVer2 & "CSV/0009/20240201/M02.csv"))
+    End Sub
+
+    <Fact>
+    Public Sub Ver2_makers_shift_the_maker_references_even_without_Ver2_panels_or_customers()
+        Table(sData, "PanelTbl")
+        Table(sData, "KokyakuTbl")
+
+        Assert.False(Merge().Item1)
+
+        Dim data As New clsDataAccess
+        Dim panels As New ArrayList, kokyaku As New ArrayList
+        Assert.True(data.SetPanelTbl(sData, panels) And data.SetKokyakuTbl(sData, kokyaku))
+        Assert.Equal({"P1_ 0015"}, panels.Cast(Of PANEL).Select(Function(p) p.sPanelKata & " " & p.sPanelMaker))
+        Assert.Equal({"0001 0015", "0002 "}, kokyaku.Cast(Of KOKYAKU).Select(Function(k) k.sKokyakuNo & " " & k.sPanelMaker))
     End Sub
 
     <Fact>
@@ -76,7 +90,7 @@ Public Class AddToListTests
         File.Delete(sData & "KokyakuTbl.csv")
         Dim before As String() = DataFiles()
 
-        Assert.Equal("メーカ情報、顧客情報の設定で失敗しました。", Merge().Item3)
+        Assert.Equal(Tuple.Create(True, Color.Red, "メーカ情報、顧客情報の設定で失敗しました。"), Merge())
         Assert.Equal(before, DataFiles())
     End Sub
 
@@ -85,10 +99,12 @@ Public Class AddToListTests
         Directory.Delete(sVer1 & "CONV/0002", True)
         Dim before As String() = DataFiles()
 
-        Merge()
+        Dim message As Tuple(Of Boolean, Color, String) = Merge()
 
+        Assert.Equal(Tuple.Create(True, Color.Red), Tuple.Create(message.Item1, message.Item2))
+        Assert.EndsWith("0002　のコピーに失敗しました。", message.Item3)
         Assert.Equal(before, DataFiles())
-        Assert.True(File.Exists(sVer2 & "CSV/0001/20240101/M01.csv"))
+        Assert.True(File.Exists(sVer2 & "CSV/0008/20240101/M01.csv"))
     End Sub
 
     <Fact>
@@ -100,6 +116,7 @@ Public Class AddToListTests
 
         Assert.True(message.Item1)
         Assert.Equal(Color.Red, message.Item2)
+        Assert.Contains("A1", message.Item3)
         Assert.Equal(before, DataFiles())
     End Sub
 

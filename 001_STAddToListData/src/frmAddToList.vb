@@ -347,9 +347,10 @@ Public Class frmAddToList
         'パスを設定
         sPath = Me.txtInstollPathForVer2.Text.Trim() & "DATA\"
 
-        ' A failure here returns without an exception, so only the text in sDispMassage records
-        ' it.
+        ' A failure here returns without an exception, so sDispMassage holds its text and
+        ' bDispMessage has RunWorkerCompleted show it.
         If fReadData(sPath, Me.sDispMassage) = False Then
+            bDispMessage = True
             Exit Sub
         End If
 
@@ -359,6 +360,7 @@ Public Class frmAddToList
         sOldPath = Me.txtDataOutputPathFromVer1.Text.Trim() & "CONV\"
 
         If fReadDataVer1(sOldPath, Me.sDispMassage) = False Then
+            bDispMessage = True
             Exit Sub
         End If
 
@@ -366,6 +368,8 @@ Public Class frmAddToList
 
         'メーカコード最大値を取得する。
         If DataAccess.GetMakerMaxCode(sValue, Me.sArrMaker) = False Then
+            Me.sDispMassage = "メーカコード最大値の取得に失敗しました。"
+            bDispMessage = True
             Exit Sub
         End If
 
@@ -400,7 +404,8 @@ Public Class frmAddToList
         '一時対応、理由は追加の単位が一拠点しかないため。
         Me.sArrPanel.AddRange(Me.sArrPanelV1)
 
-        If iValueOld > 0 Then
+        ' The maker codes were shifted when Ver2 had makers, even if it has no panels.
+        If iValueOld > 0 OrElse iMakerIndex > 0 Then
             For iCnt As Integer = iValueOld To Me.sArrPanel.Count - 1
 
                 PanelData = DirectCast(Me.sArrPanel(iCnt), ST_AddToListData.clsDefine.PANEL)
@@ -424,6 +429,8 @@ Public Class frmAddToList
 
         '顧客コード最大値を取得する。
         If DataAccess.GetKokyakuMaxCode(sValue, Me.sArrKokyaku) = False Then
+            Me.sDispMassage = "顧客コード最大値の取得に失敗しました。"
+            bDispMessage = True
             Exit Sub
         End If
         iKokyakuIndex = CInt(sValue)
@@ -432,7 +439,8 @@ Public Class frmAddToList
         '一時対応、理由は追加の単位が一拠点しかないため。
         Me.sArrKokyaku.AddRange(Me.sArrKokyakuV1)
 
-        If iValueOld > 0 Then
+        ' As for panels, the maker reference follows the shifted maker codes.
+        If iValueOld > 0 OrElse iMakerIndex > 0 Then
             For iCnt As Integer = iValueOld To Me.sArrKokyaku.Count - 1
 
                 KokyakuData = DirectCast(Me.sArrKokyaku(iCnt), ST_AddToListData.clsDefine.KOKYAKU)
@@ -466,13 +474,17 @@ Public Class frmAddToList
 
             SokuteiData = DirectCast(Me.sArrSokutei(iCnt), ST_AddToListData.clsDefine.KEISOKU_DATA)
 
-            ' The folder is copied under its old Ver1 code before the code is changed. A failed
-            ' copy stops the run, leaving earlier folders already copied and no data file saved.
-            If FileIO.pfCopyDir(sOldPath & SokuteiData.sCode, sPath) = False Then
+            ' Measurement codes are offset by the customer maximum, not by a measurement maximum.
+            sValue = Format(CInt(SokuteiData.sCode) + iKokyakuIndex, "0000")
+            ' The Ver1 folder is copied under the new code, which the saved record points to. A
+            ' failed copy stops the run, leaving earlier folders already copied and no data file
+            ' saved.
+            If FileIO.pfCopyDir(sOldPath & SokuteiData.sCode, sPath & sValue) = False Then
+                Me.sDispMassage = sOldPath & SokuteiData.sCode & "　のコピーに失敗しました。"
+                bDispMessage = True
                 Exit Sub
             End If
-            ' Measurement codes are offset by the customer maximum, not by a measurement maximum.
-            SokuteiData.sCode = Format(CInt(SokuteiData.sCode) + iKokyakuIndex, "0000")
+            SokuteiData.sCode = sValue
 
             'ｾｯﾄ
             Me.sArrSokutei(iCnt) = SokuteiData
@@ -494,19 +506,27 @@ Public Class frmAddToList
         ' Tables are saved maker, panel, customer, then measurement. A failure stops the run with
         ' the earlier tables already written.
         If DataAccess.SaveCnvMakerTbl(sPath, Me.sArrMaker) = False Then
+            Me.sDispMassage = sPath & "　への保存に失敗しました。"
+            bDispMessage = True
             Exit Sub
         End If
 
         If DataAccess.SaveCnvPanelTbl(sPath, Me.sArrPanel) = False Then
+            Me.sDispMassage = sPath & "　への保存に失敗しました。"
+            bDispMessage = True
             Exit Sub
         End If
         Me.bgwListAdd.ReportProgress(90)
 
         If DataAccess.SaveCnvKokyakuTbl(sPath, Me.sArrKokyaku) = False Then
+            Me.sDispMassage = sPath & "　への保存に失敗しました。"
+            bDispMessage = True
             Exit Sub
         End If
 
         If DataAccess.SaveCnvSokuteiTbl(sPath, Me.sArrSokutei) = False Then
+            Me.sDispMassage = sPath & "　への保存に失敗しました。"
+            bDispMessage = True
             Exit Sub
         End If
 
@@ -524,15 +544,15 @@ Public Class frmAddToList
     Private Sub bgwListAdd_RunWorkerCompleted(sender As System.Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgwListAdd.RunWorkerCompleted
 
         '終了
-        Call fWriteEnd(Me.sDispMassage)
+        Call fWriteEnd(If(e.Error Is Nothing, Me.sDispMassage, e.Error.Message))
 
         If e.Cancelled = True Then
             '中止された場合、
         Else
-            ' Only an exception shows the message label in red. fWriteStart hid it, and it stays
-            ' hidden otherwise.
-            If Not (e.Error Is Nothing) Then
-                '例外が発生した場合、
+            ' An exception or a failure flagged in bDispMessage shows the message label in red.
+            ' fWriteStart hid it, and it stays hidden after a successful run.
+            If Not (e.Error Is Nothing) OrElse bDispMessage = True Then
+                '例外または失敗の場合、
                 Me.lblMsg.Visible = True
                 Me.lblMsg.ForeColor = Color.Red
             End If
