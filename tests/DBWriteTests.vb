@@ -58,29 +58,54 @@ Public Class DBWriteTests
         Assert.Equal(csv1, File.ReadAllBytes(sConv & "0002/20240201/M03_AB12.csv"))
     End Sub
 
-    <Fact>
-    Public Sub A_failed_query_shows_its_message_in_red_and_writes_nothing()
-        db.Exec("DROP TABLE M_パネルメーカー")
+    ''' <summary>A failed query, and a maker code that is not a number (an exception in the worker).</summary>
+    <Theory>
+    <InlineData("DROP TABLE M_パネルメーカー", "M_パネルメーカー")>
+    <InlineData("INSERT INTO M_パネルメーカー VALUES ('A1', 'A社')", """A1""")>
+    Public Sub A_failure_shows_its_message_in_red_and_writes_nothing(ByVal sSQL As String, ByVal sInMessage As String)
+        db.Exec(sSQL)
 
         Dim message As Tuple(Of Boolean, Color, String) = Export()
 
         Assert.True(message.Item1)
         Assert.Equal(Color.Red, message.Item2)
-        Assert.Contains("M_パネルメーカー", message.Item3)
+        Assert.Contains(sInMessage, message.Item3)
         Assert.False(Directory.Exists(sConv))
     End Sub
 
-    <Fact>
-    Public Sub A_csv_that_cannot_be_written_removes_the_CONV_folder()
+    ''' <summary>A file where a customer's CSV folder goes, or a folder where the maker table goes.</summary>
+    <Theory>
+    <InlineData("0001", "0001\20240101　の作成に失敗しました。")>
+    <InlineData("MakerTbl.csv", "CONV\　の作成に失敗しました。")>
+    Public Sub An_output_that_cannot_be_written_shows_its_message_and_removes_the_CONV_folder(ByVal sObstacle As String, ByVal sEnd As String)
         db.Exec("INSERT INTO M_パネルメーカー VALUES ('0001', 'A社')")
         db.Exec("INSERT INTO M_パネル情報 VALUES ('P1', '0001', 1, 2, 3, 4)")
         AddKokyaku("0001", "山田", "0001", "P1")
         AddKeisoku("0001", "20240101", "M01_AB12.csv", {1})
         Directory.CreateDirectory(sConv)
-        File.WriteAllText(sConv & "0001", "a file where the customer's folder goes")
+        If sObstacle = "0001" Then
+            File.WriteAllText(sConv & sObstacle, "a file where the customer's folder goes")
+        Else
+            Directory.CreateDirectory(sConv & sObstacle)
+        End If
 
-        Assert.EndsWith("の作成に失敗しました。", Export().Item3)
+        Dim message As Tuple(Of Boolean, Color, String) = Export()
+
+        Assert.Equal(Tuple.Create(True, Color.Red), Tuple.Create(message.Item1, message.Item2))
+        Assert.EndsWith(sEnd, message.Item3)
         Assert.False(Directory.Exists(sConv))
+    End Sub
+
+    <Fact>
+    Public Sub A_measurement_whose_customer_was_deleted_is_found_with_no_name()
+        AddKokyaku("0001", "山田", "0001", "")
+        AddKeisoku("0001", "20240101", "M01_AB12.csv", {1})
+        Dim sqlmdl As New clsSqlmdl
+        Assert.True(sqlmdl.DeleteKokyakuInf("0001"))
+
+        Dim sName As String = "?"
+        Assert.True(sqlmdl.ChkKeisokuKanri("20240101", "M01_AB12.csv", sName))
+        Assert.Equal("", sName)
     End Sub
 
 End Class

@@ -783,7 +783,12 @@ UpdatePanelKatasiki_Exit:
         If clsDBO.GetDataSet(sSQL, dsDataSet, "DataSetTable") = True Then
             If dsDataSet.Tables(0).Rows.Count >= 1 Then
                 For iCount = 0 To dsDataSet.Tables(0).Rows.Count - 1
-                    sKokyakuName = dsDataSet.Tables(0).Rows(iCount).Item("顧客名称")
+                    ' A measurement whose customer was deleted has no name.
+                    If IsDBNull(dsDataSet.Tables(0).Rows(iCount).Item("顧客名称")) Then
+                        sKokyakuName = ""
+                    Else
+                        sKokyakuName = dsDataSet.Tables(0).Rows(iCount).Item("顧客名称")
+                    End If
                     bRet = True
                 Next
             End If

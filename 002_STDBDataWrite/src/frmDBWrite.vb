@@ -431,9 +431,10 @@ Public Class frmDBWrite
                 'CSV作成先フォルダ名を設定
                 sAllPath = txtDbOutputPath.Text.Trim
 
-                If sqlmdl.RecoverCSV_ByKokyaku(sOldCode, sNewCode, sAllPath, Me.lblMsg.Text) = False Then
+                If sqlmdl.RecoverCSV_ByKokyaku(sOldCode, sNewCode, sAllPath, sDispMassage) = False Then
                     ' Flags the partial output so that fWriteEnd deletes the CONV folder.
                     bDelFile = True
+                    bDispMessage = True
                     Exit Sub
                 End If
 
@@ -446,12 +447,16 @@ Public Class frmDBWrite
         sAllPath = txtDbOutputPath.Text.Trim & "CONV\"
         If mclsDataAccess.SaveCnvMakerTbl(sAllPath, sArrMaker) = False Then
             'エラー
+            sDispMassage = sAllPath & "　の作成に失敗しました。"
+            bDispMessage = True
             bDelFile = True
             Exit Sub
         End If
 
         'ver1用CONVファイル作成
         If mclsDataAccess.SaveCnvPanelTbl(sAllPath, sArrPanel) = False Then
+            sDispMassage = sAllPath & "　の作成に失敗しました。"
+            bDispMessage = True
             bDelFile = True
             Exit Sub
         End If
@@ -459,12 +464,16 @@ Public Class frmDBWrite
 
         'ver1用CONVファイル作成
         If mclsDataAccess.SaveCnvKokyakuTbl(sAllPath, sArrKokyaku) = False Then
+            sDispMassage = sAllPath & "　の作成に失敗しました。"
+            bDispMessage = True
             bDelFile = True
             Exit Sub
         End If
 
         'ver1用測定管理ファイルCONVファイル作成
         If mclsDataAccess.SaveCnvSokuteiTbl(sAllPath, sArrSokutei) = False Then
+            sDispMassage = sAllPath & "　の作成に失敗しました。"
+            bDispMessage = True
             bDelFile = True
             Exit Sub
         End If
@@ -486,7 +495,7 @@ Public Class frmDBWrite
         ElseIf e.Error IsNot Nothing OrElse bDispMessage = True Then
             lblMsg.Visible = True
             lblMsg.ForeColor = Color.Red
-            lblMsg.Text = sDispMassage
+            lblMsg.Text = If(e.Error Is Nothing, sDispMassage, e.Error.Message)
             Return
         Else
 
