@@ -66,7 +66,7 @@ Public Class frmAddToList
         bDispMessage = False
         sDispMassage = ""
     End Sub
-    Private Sub frmDBWrite_Activated(sender As Object, _
+    Private Sub frmAddToList_Activated(sender As Object, _
                           e As System.EventArgs) Handles Me.Activated
         'フォーム(枠)のサイズ設定
         Me.Height = 421
@@ -387,7 +387,7 @@ Public Class frmAddToList
             ' "0015". When the existing list was empty, the Ver1 codes are kept unchanged.
             For iCnt As Integer = iValueOld To Me.sArrMaker.Count - 1
 
-                MakerData = DirectCast(Me.sArrMaker(iCnt), ST_AddToListData.clsDefine.PANEL_MAKER)
+                MakerData = DirectCast(Me.sArrMaker(iCnt), clsDefine.PANEL_MAKER)
                 ' "0000" pads to four digits. Codes above 9999 come out longer.
                 MakerData.sPanelMaker = Format(CInt(MakerData.sPanelMaker) + iMakerIndex, "0000")
 
@@ -408,7 +408,7 @@ Public Class frmAddToList
         If iValueOld > 0 OrElse iMakerIndex > 0 Then
             For iCnt As Integer = iValueOld To Me.sArrPanel.Count - 1
 
-                PanelData = DirectCast(Me.sArrPanel(iCnt), ST_AddToListData.clsDefine.PANEL)
+                PanelData = DirectCast(Me.sArrPanel(iCnt), clsDefine.PANEL)
 
                 'Ver1の対応する前提は一拠点。
                 If PanelData.sPanelMaker <> "" Then
@@ -443,7 +443,7 @@ Public Class frmAddToList
         If iValueOld > 0 OrElse iMakerIndex > 0 Then
             For iCnt As Integer = iValueOld To Me.sArrKokyaku.Count - 1
 
-                KokyakuData = DirectCast(Me.sArrKokyaku(iCnt), ST_AddToListData.clsDefine.KOKYAKU)
+                KokyakuData = DirectCast(Me.sArrKokyaku(iCnt), clsDefine.KOKYAKU)
 
                 ' Customer numbers are shifted by the customer maximum, while their maker
                 ' reference uses the maker offset.
@@ -472,7 +472,7 @@ Public Class frmAddToList
         ' empty.
         For iCnt As Integer = iValueOld To Me.sArrSokutei.Count - 1
 
-            SokuteiData = DirectCast(Me.sArrSokutei(iCnt), ST_AddToListData.clsDefine.KEISOKU_DATA)
+            SokuteiData = DirectCast(Me.sArrSokutei(iCnt), clsDefine.KEISOKU_DATA)
 
             ' Measurement codes are offset by the customer maximum, not by a measurement maximum.
             sValue = Format(CInt(SokuteiData.sCode) + iKokyakuIndex, "0000")
