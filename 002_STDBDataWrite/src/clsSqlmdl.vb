@@ -22,7 +22,7 @@ Public Class clsSqlmdl
             ' The database file at this fixed path is attached to the local SQLEXPRESS instance
             ' using Windows authentication.
             .DbConnectionStr = "Data Source=.\SQLEXPRESS;AttachDbFilename=C:\TRACE_PC\MSSQL\TRACE_PC.mdf;Initial Catalog=TRACE_PC;Integrated Security=True"
-            .DBMSTyep = CStr(1)
+            .DBMSTyep = "1"
         End With
     End Sub
 
@@ -102,11 +102,11 @@ Public Class clsSqlmdl
         Else
             LastErrInf = clsDBO.LastErrInf
             ErrMsg = clsDBO.ErrMsg
-            GoTo GetKokyakuInf_Exit
+            GoTo GetKokyakuName_Exit
         End If
 
         bRet = True
-GetKokyakuInf_Exit:
+GetKokyakuName_Exit:
         GetKokyakuName = bRet
     End Function
 
@@ -840,7 +840,7 @@ UpdatePanelKatasiki_Exit:
             ErrMsg = clsDBO.ErrMsg
             ' Only this method also shows the error in a message box, so the call blocks until the
             ' message is dismissed.
-            MsgBox(ErrMsg.ToString)
+            MsgBox(ErrMsg)
         End If
 
         MakeKeisokuKanriData = bRet

@@ -331,7 +331,7 @@ Public Class frmDBWrite
                     'インスタンス生成
                     uKokyaku = New clsDefine.KOKYAKU()
 
-                    uKokyaku.sKokyakuNo = CStr(Format(iLoop, "0000"))
+                    uKokyaku.sKokyakuNo = Format(iLoop, "0000")
                     '顧客情報を取得
                     If sqlmdl.GetKokyakuInf(uKokyaku) = False Then
                         sConvKokyaku.Add(uKokyaku.sKokyakuNo, "")
@@ -372,8 +372,7 @@ Public Class frmDBWrite
                 uPanelMaker.sPanelMaker = CStr(sConvMaker.Item(uPanelMaker.sPanelMaker))
                 'パネルメーカー名に続き記号を付ける
                 uPanelMaker.sPanelMakerName = uPanelMaker.sPanelMakerName & "_"
-                ' Stores the item back. This is needed if the element type is a structure, because
-                ' CType would then unbox a copy.
+                ' Stores the item back. PANEL_MAKER is a structure, so CType unboxed a copy.
                 sArrMaker(iLoop) = uPanelMaker
             Next
         End If
