@@ -1,7 +1,7 @@
 Imports ST_AddToListData
 Imports ST_AddToListData.clsDefine
 
-''' <summary>リスト追加 (A3): frmAddToList's worker merging a Ver1 CONV output into a Ver2 installation.</summary>
+''' <summary>リスト追加: frmAddToList's worker merging a Ver1 CONV output into a Ver2 installation.</summary>
 Public Class AddToListTests
 
     Private ReadOnly sVer1 As String = Ui.NewFolder()

@@ -1,7 +1,7 @@
 Imports ST_DBDataWrite
 Imports ST_DBDataWrite.clsDefine
 
-''' <summary>DBデータ書き出し (B3): frmDBWrite's worker reading the stand-in through clsSqlmdl.</summary>
+''' <summary>DBデータ書き出し: frmDBWrite's worker reading the stand-in through clsSqlmdl.</summary>
 Public Class DBWriteTests
     Implements IClassFixture(Of StandIn)
 

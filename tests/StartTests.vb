@@ -1,7 +1,7 @@
 Imports ST_AddToListData
 Imports ST_DBDataWrite
 
-''' <summary>Start (A1, B1), 参照 (A2, B2) and 終了 (A4, B4) of both tools.</summary>
+''' <summary>Start, 参照 and 終了 of both tools.</summary>
 Public Class StartTests
 
     Private Shared ReadOnly sOutData As String = Path.Combine(Path.GetDirectoryName(Application.StartupPath), "OUTDATA") & Path.DirectorySeparatorChar
